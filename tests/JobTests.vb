@@ -10,4 +10,66 @@ Public Class JobTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub CoinsAddTheirCreditAndTurnOnTheItemsTheyReach()
+        Using machine As New Machine()
+            machine.Insert("coin 2", "coin 2")
+            machine.WaitFor(Function() machine.Text("TextBox1") = "0.50")
+            machine.Insert("coin 3")
+            machine.WaitFor(Function() machine.Text("TextBox1") = "1.50")
+            Assert.Equal({True, True, False}, {machine.Enabled("Button1"), machine.Enabled("Button2"), machine.Enabled("Button3")})
+            Assert.Equal("Press Item Button.", machine.Text("Label9"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BillInEscrowIsStackedAndCredited()
+        Using machine As New Machine()
+            machine.Insert("bill 0")
+            machine.WaitFor(Function() machine.Text("TextBox1") = "1.00")
+            machine.WaitFor(Function() machine.Form.BillsStacked(0) = 1)
+            Assert.Contains("bill 0 stacked", machine.Log())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BuyingPaysTheChangeAndAcceptsCashAgain()
+        Using machine As New Machine()
+            machine.Insert("coin 3", "coin 3")
+            machine.WaitFor(Function() machine.Text("TextBox1") = "2.00")
+            machine.Click("Button2")
+            Assert.Equal("Thank you for buying ...", machine.Text("Label9"))
+            Assert.Equal({"0.65", "0.00"}, {machine.Text("TextBox2"), machine.Text("TextBox1")})
+            Assert.Equal({"dispensed 2 of coin 2", "dispensed 1 of coin 1", "dispensed 1 of coin 0"}, machine.Dispensed())
+            machine.WaitFor(Function() machine.Text("Label9") = "Accepting Cash", 10)
+            Assert.Equal("0.00", machine.Text("TextBox2"))
+            machine.Insert("coin 0")
+            machine.WaitFor(Function() machine.Text("TextBox1") = "0.05")
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CoinReturnLeverRefundsTheDepositAndIsIgnoredWithoutOne()
+        Using machine As New Machine()
+            machine.Insert("return")
+            machine.WaitFor(Function() machine.Form.ChangerStatus = 1)
+            Assert.Equal("Accepting Cash", machine.Text("Label9"))
+            Assert.Empty(machine.Dispensed())
+
+            machine.Insert("coin 2", "coin 1")
+            machine.WaitFor(Function() machine.Text("TextBox1") = "0.35")
+            machine.Insert("return")
+            machine.WaitFor(Function() machine.Text("Label9") = "Canceling ...")
+            Assert.Equal({"0.35", "0.00"}, {machine.Text("TextBox2"), machine.Text("TextBox1")})
+            Assert.Equal({"dispensed 1 of coin 2", "dispensed 1 of coin 1"}, machine.Dispensed())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ClosingDisablesEveryCoinAndBillType()
+        Dim machine As New Machine()
+        machine.Dispose()
+        Assert.Equal({"coin types enabled 0000", "bill types enabled 0000"}, machine.Log().Skip(2))
+    End Sub
+
 End Class

@@ -33,21 +33,28 @@ Public Class Machine
         Return File.ReadAllLines(logPath)
     End Function
 
+    Public Function Dispensed() As String()
+        Return Log().Where(Function(line) line.StartsWith("dispensed")).ToArray()
+    End Function
+
+    Public Sub Click(name As String)
+        CType(Form.Controls(name), Button).PerformClick()
+    End Sub
+
     ''' <summary>Pumps the form's messages until the condition holds, or fails after the time-out.</summary>
-    Public Sub WaitFor(condition As Func(Of Boolean), Optional seconds As Double = 5, Optional everyPump As Action = Nothing)
+    Public Sub WaitFor(condition As Func(Of Boolean), Optional seconds As Double = 5)
         Dim deadline = DateTime.Now.AddSeconds(seconds)
         While Not condition()
             Assert.True(DateTime.Now < deadline, "timed out")
             Application.DoEvents()
-            everyPump?.Invoke()
             Threading.Thread.Sleep(20)
         End While
     End Sub
 
     ''' <summary>Pumps the form's messages for a while.</summary>
-    Public Sub Idle(seconds As Double, Optional everyPump As Action = Nothing)
+    Public Sub Idle(seconds As Double)
         Dim deadline = DateTime.Now.AddSeconds(seconds)
-        WaitFor(Function() DateTime.Now >= deadline, seconds + 1, everyPump)
+        WaitFor(Function() DateTime.Now >= deadline, seconds + 1)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
