@@ -51,12 +51,6 @@ Public Class Machine
         End While
     End Sub
 
-    ''' <summary>Pumps the form's messages for a while.</summary>
-    Public Sub Idle(seconds As Double)
-        Dim deadline = DateTime.Now.AddSeconds(seconds)
-        WaitFor(Function() DateTime.Now >= deadline, seconds + 1)
-    End Sub
-
     Public Sub Dispose() Implements IDisposable.Dispose
         Form.Close()
         Form.Dispose()
