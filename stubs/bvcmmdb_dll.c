@@ -214,12 +214,11 @@ int MDB_IF_OpenInterface(unsigned char *com_port, int *handle)
 int MDB_IF_ExecCommand(int handle, unsigned char *command, int command_length,
                        unsigned char *receive, int *receive_length)
 {
-    unsigned char copy[36];
-    memcpy(copy, command, command_length < 36 ? command_length : 36);
-    if (copy[0] >= 0x08 && copy[0] <= 0x0D)
-        return coin_changer(copy, receive, receive_length);
-    if (copy[0] >= 0x30 && copy[0] <= 0x36)
-        return bill_validator(copy, receive, receive_length);
+    /* Form1 receives into the command's own buffer: each command is read whole before a reply. */
+    if (command[0] >= 0x08 && command[0] <= 0x0D)
+        return coin_changer(command, receive, receive_length);
+    if (command[0] >= 0x30 && command[0] <= 0x36)
+        return bill_validator(command, receive, receive_length);
     *receive_length = 0;
     return MDB_IF_NO_RESPONSE;
 }
