@@ -92,9 +92,9 @@ Public Class Form1
     Public StackerFullStatus As UInt16     ' Bit-encoded : Bit – 15 (MSB) ... Bit – 0 (LSB)
 
     ' Cash Limit Info
-    Public BillsStacked(16) As Byte  ' Bill Stacked
-    Public BillsAccepted(16) As Byte ' Bill Accepted
-    Public BillsReturned(16) As Byte ' Bill Returned
+    Public BillsStacked(16) As Int32  ' Bill Stacked
+    Public BillsAccepted(16) As Int32 ' Bill Accepted
+    Public BillsReturned(16) As Int32 ' Bill Returned
 
     ' Validator Status Info
     Public BillValiStatus As Byte
@@ -488,10 +488,11 @@ Public Class Form1
                     bill_type = bill_type Or &H8000
                 End If
             Next
+            ' Bytes 3 and 4 enable escrow, so every bill is reported in escrow, where it is credited.
             buf(1) = &HFF
             buf(2) = &HFF
-            buf(3) = 0
-            buf(4) = 0
+            buf(3) = &HFF
+            buf(4) = &HFF
             cmd_len = 5
             recv_len = BUF_SIZE
             status = ExecCommand(ifHndl, buf, cmd_len, buf, recv_len)
@@ -575,9 +576,8 @@ Public Class Form1
         Mask = &H1
         Sum = 0
         For i = 0 To 15
-            ' Bit i of CoinTypeRouting gates coin type i. Coins of a type whose bit is clear are
-            ' still counted in CoinsDeposited but add no credit.
-            If (CoinTypeRouting And Mask) <> 0 Then
+            ' Coins routed to a tube and coins routed to the cashbox both add their credit.
+            If CoinsDeposited(i) <> 0 Then
                 ' For example, 3 coins with credit 5 and scaling factor 5 add 75.
                 Sum = Sum + CoinsDeposited(i) * CoinTypeCredit(i) * CoinScalingFactor
             End If
@@ -637,13 +637,17 @@ Public Class Form1
                 If (cnt <> 15) Then
                     ' PayingFlag is set only when a dispense command is actually sent.
                     PayingFlag = True
-                    buf(0) = &HD
                     ' The count goes in the high nibble and the coin type in the low nibble. For
-                    ' example, 3 coins of type 2 give 0x32.
-                    buf(1) = (Coin100 << 4) Or cnt
-                    cmd_len = 2
-                    recv_len = BUF_SIZE
-                    status = ExecCommand(ifHndl, buf, cmd_len, buf, recv_len)
+                    ' example, 3 coins of type 2 give 0x32. A nibble holds at most 15 coins, so
+                    ' more are sent in several commands.
+                    Do While (Coin100 > 0)
+                        buf(0) = &HD
+                        buf(1) = (Math.Min(Coin100, 15) << 4) Or cnt
+                        cmd_len = 2
+                        recv_len = BUF_SIZE
+                        status = ExecCommand(ifHndl, buf, cmd_len, buf, recv_len)
+                        Coin100 -= Math.Min(Coin100, 15)
+                    Loop
                 End If
             End If
             If (Coin25 > 0) Then
@@ -731,6 +735,8 @@ Public Class Form1
         TotalDeposit = 0
         TotalCoinAccepted = 0
         TotalBillAccepted = 0
+        Array.Clear(CoinsDeposited, 0, 16)
+        Array.Clear(BillsDeposited, 0, 16)
 
         dblItem1 = TotalDeposit / BillScalingFactor
         TextBox1.Text = dblItem1.ToString("F2")
@@ -806,10 +812,9 @@ Public Class Form1
             End If
             If (TotalDeposit >= MinimumItemAmount) Then
                 Label9.Text = "Press Item Button."
-            Else
-                If (TotalDeposit >= MaxItemAmount) Then
-                    DeacceptCash()
-                End If
+            End If
+            If (TotalDeposit >= MaxItemAmount) Then
+                DeacceptCash()
             End If
         End If
     End Sub
@@ -838,6 +843,8 @@ Public Class Form1
         TotalDeposit = 0
         TotalCoinAccepted = 0
         TotalBillAccepted = 0
+        Array.Clear(CoinsDeposited, 0, 16)
+        Array.Clear(BillsDeposited, 0, 16)
 
         dblItem1 = TotalDeposit / BillScalingFactor
         TextBox1.Text = dblItem1.ToString("F2")
@@ -867,6 +874,8 @@ Public Class Form1
         TotalDeposit = 0
         TotalCoinAccepted = 0
         TotalBillAccepted = 0
+        Array.Clear(CoinsDeposited, 0, 16)
+        Array.Clear(BillsDeposited, 0, 16)
 
         dblItem1 = TotalDeposit / BillScalingFactor
         TextBox1.Text = dblItem1.ToString("F2")
@@ -894,6 +903,8 @@ Public Class Form1
         TotalDeposit = 0
         TotalCoinAccepted = 0
         TotalBillAccepted = 0
+        Array.Clear(CoinsDeposited, 0, 16)
+        Array.Clear(BillsDeposited, 0, 16)
 
         dblItem1 = TotalDeposit / BillScalingFactor
         TextBox1.Text = dblItem1.ToString("F2")
@@ -901,8 +912,11 @@ Public Class Form1
     End Sub
 
     Private Sub Form1_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
-        ' Disables all coin and bill types before the form closes.
+        ' Stops polling, disables all coin and bill types and closes the interface before the form
+        ' closes.
+        Timer1.Enabled = False
         DeacceptCash()
+        CloseIF(ifHndl)
     End Sub
 
 End Class

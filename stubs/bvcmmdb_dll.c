@@ -2,7 +2,7 @@
  * (addresses 0x08 to 0x0D) and a bill validator (0x30 to 0x36) behind it. It keeps the devices'
  * state in this process, so that Form1 runs on a machine without the interface. The user's actions
  * are lines of the file named by MDB_STUB_INPUT (default /tmp/mdb_input.txt): "coin T", "bill T",
- * "return". What the devices do goes one line each to stderr, or to the file named by MDB_STUB_LOG.
+ * "return". Lines written before a command took place before it, so each command first reads them. What the devices do goes one line each to stderr, or to the file named by MDB_STUB_LOG.
  * Build: gcc -shared -fPIC -o libbvcmmdb_dll.so bvcmmdb_dll.c */
 #include <stdarg.h>
 #include <stdio.h>
@@ -10,16 +10,17 @@
 #include <string.h>
 
 #define MDB_IF_OK 0
+#define MDB_IF_INVALID_HANDLE 1
 #define MDB_IF_NO_RESPONSE 4
 #define TUBE_FULL 50
 
-static const unsigned char coin_setup[23] = {3, 0x18, 0x40, 5, 2, 0x00, 0x0F, 1, 2, 5, 20};
+static const unsigned char coin_setup[23] = {3, 0x18, 0x40, 5, 2, 0x00, 0x0F, 1, 2, 5, 20, 10};
 static const unsigned char bill_setup[27] = {1, 0x18, 0x40, 0x00, 100, 2, 0x01, 0xF4, 0, 0, 0xFF,
                                              1, 5, 10, 20};
 
-static unsigned char tubes[16] = {40, 40, 30, 10};
-static unsigned int coins_enabled, bills_enabled, stacked;
-static int payout_busy, escrow_bill = -1;
+static unsigned char tubes[16] = {40, 40, 30, 20};
+static unsigned int coins_enabled, bills_enabled, bills_escrow, stacked;
+static int payout_busy, escrow_bill = -1, open_handle;
 static unsigned char coin_events[64], bill_events[64];
 static int coin_count, bill_count;
 static long input_pos;
@@ -57,7 +58,8 @@ static void insert_coin(int type)
         log_line("coin %d refused", type);
         return;
     }
-    if (tubes[type] < TUBE_FULL) {
+    /* A type without its routing bit has no tube and always goes to the cashbox. */
+    if ((coin_setup[5] << 8 | coin_setup[6]) >> type & 1 && tubes[type] < TUBE_FULL) {
         tubes[type]++;
         push(coin_events, &coin_count, 0x40 | type);
     } else {
@@ -73,12 +75,18 @@ static void insert_bill(int type)
         log_line("bill %d refused", type);
         return;
     }
+    if (!(bills_escrow >> type & 1)) {
+        push(bill_events, &bill_count, 0x80 | type);
+        stacked++;
+        log_line("bill %d stacked", type);
+        return;
+    }
     escrow_bill = type;
     push(bill_events, &bill_count, 0x90 | type);
     log_line("bill %d in escrow", type);
 }
 
-/* Reads the complete lines written to the input file since the last poll. */
+/* Reads the complete lines written to the input file since the last command. */
 static void read_input(void)
 {
     char line[64];
@@ -138,7 +146,6 @@ static int coin_changer(const unsigned char *command, unsigned char *receive, in
         memcpy(tube_status + 2, tubes, sizeof tubes);
         return reply(tube_status, sizeof tube_status, receive, receive_length);
     case 0x0B:
-        read_input();
         payout_busy = 0;
         return poll(coin_events, &coin_count, receive, receive_length);
     case 0x0C:
@@ -171,10 +178,10 @@ static int bill_validator(const unsigned char *command, unsigned char *receive, 
     case 0x31:
         return reply(bill_setup, sizeof bill_setup, receive, receive_length);
     case 0x33:
-        read_input();
         return poll(bill_events, &bill_count, receive, receive_length);
     case 0x34:
         bills_enabled = command[1] << 8 | command[2];
+        bills_escrow = command[3] << 8 | command[4];
         log_line("bill types enabled %04X", bills_enabled);
         break;
     case 0x35:
@@ -207,7 +214,15 @@ int MDB_IF_OpenInterface(unsigned char *com_port, int *handle)
         input_pos = ftell(in);
         fclose(in);
     }
-    *handle = 1;
+    *handle = open_handle = 1;
+    return MDB_IF_OK;
+}
+
+int MDB_IF_CloseInterface(int handle)
+{
+    if (handle != open_handle || handle == 0)
+        return MDB_IF_INVALID_HANDLE;
+    open_handle = 0;
     return MDB_IF_OK;
 }
 
@@ -215,6 +230,9 @@ int MDB_IF_ExecCommand(int handle, unsigned char *command, int command_length,
                        unsigned char *receive, int *receive_length)
 {
     /* Form1 receives into the command's own buffer: each command is read whole before a reply. */
+    if (handle != open_handle || handle == 0)
+        return MDB_IF_INVALID_HANDLE;
+    read_input();
     if (command[0] >= 0x08 && command[0] <= 0x0D)
         return coin_changer(command, receive, receive_length);
     if (command[0] >= 0x30 && command[0] <= 0x36)

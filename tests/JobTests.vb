@@ -19,6 +19,9 @@ Public Class JobTests
             machine.WaitFor(Function() machine.Text("TextBox1") = "1.50")
             Assert.Equal({True, True, False}, {machine.Enabled("Button1"), machine.Enabled("Button2"), machine.Enabled("Button3")})
             Assert.Equal("Press Item Button.", machine.Text("Label9"))
+            ' A 50c coin has no tube and goes to the cashbox.
+            machine.Insert("coin 4")
+            machine.WaitFor(Function() machine.Text("TextBox1") = "2.00")
         End Using
     End Sub
 
@@ -37,14 +40,21 @@ Public Class JobTests
         Using machine As New Machine()
             machine.Insert("coin 3", "coin 3")
             machine.WaitFor(Function() machine.Text("TextBox1") = "2.00")
+            ' Taken just before the click, this coin is reported by the next poll and credited once.
+            machine.Insert("coin 2")
             machine.Click("Button2")
             Assert.Equal("Thank you for buying ...", machine.Text("Label9"))
             Assert.Equal({"0.65", "0.00"}, {machine.Text("TextBox2"), machine.Text("TextBox1")})
             Assert.Equal({"dispensed 2 of coin 2", "dispensed 1 of coin 1", "dispensed 1 of coin 0"}, machine.Dispensed())
+            machine.WaitFor(Function() machine.Text("TextBox1") = "0.25")
             machine.WaitFor(Function() machine.Text("Label9") = "Accepting Cash", 10)
-            Assert.Equal("0.00", machine.Text("TextBox2"))
-            machine.Insert("coin 0")
-            machine.WaitFor(Function() machine.Text("TextBox1") = "0.05")
+            Assert.Equal({"0.00", "0.25"}, {machine.Text("TextBox2"), machine.Text("TextBox1")})
+
+            ' More than 15 coins of one value take two dispense commands.
+            machine.Insert("bill 3")
+            machine.WaitFor(Function() machine.Text("TextBox1") = "20.25")
+            machine.Click("Button3")
+            Assert.Equal({"dispensed 15 of coin 3", "dispensed 1 of coin 3", "dispensed 3 of coin 2"}, machine.Dispensed().Skip(3))
         End Using
     End Sub
 

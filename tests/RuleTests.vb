@@ -10,16 +10,6 @@ Public Class RuleTests
     End Sub
 
     <Fact>
-    Public Sub CoinOfATypeWithoutRoutingBitAddsNoCredit()
-        Using machine As New Machine()
-            machine.Form.CoinTypeRouting = &HB
-            machine.Insert("coin 2", "coin 0")
-            machine.WaitFor(Function() machine.Text("TextBox1") = "0.05")
-            Assert.Contains("coin 2 taken", machine.Log())
-        End Using
-    End Sub
-
-    <Fact>
     Public Sub PayoutBusyKeepsAcceptanceOffUntilAPollWithoutIt()
         Using machine As New Machine()
             machine.Insert("coin 3")
