@@ -2,7 +2,8 @@
  * (addresses 0x08 to 0x0D) and a bill validator (0x30 to 0x36) behind it. It keeps the devices'
  * state in this process, so that Form1 runs on a machine without the interface. The user's actions
  * are lines of the file named by MDB_STUB_INPUT (default /tmp/mdb_input.txt): "coin T", "bill T",
- * "return". Lines written before a command took place before it, so each command first reads them. What the devices do goes one line each to stderr, or to the file named by MDB_STUB_LOG.
+ * "return". Lines written before a command took place before it, so each command first reads them.
+ * What the devices do goes one line each to stderr, or to the file named by MDB_STUB_LOG.
  * Build: gcc -shared -fPIC -o libbvcmmdb_dll.so bvcmmdb_dll.c */
 #include <stdarg.h>
 #include <stdio.h>
