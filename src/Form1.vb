@@ -149,7 +149,7 @@ Public Class Form1
 
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim status, cmd_len As Int32
-        Dim buf(100) As Byte
+        Dim buf(BUF_SIZE) As Byte
         Dim recv_len As Int32
 
         enableBV = Nothing
@@ -391,7 +391,7 @@ Public Class Form1
 
     Private Sub ParseDataBillPoll(buf As Byte(), bytes As Int32)
         Dim status, cmd_len As Int32
-        Dim buf2(100) As Byte
+        Dim buf2(BUF_SIZE) As Byte
         Dim recv_len As Int32
 
         Dim sts As Int32 = 0
@@ -435,7 +435,7 @@ Public Class Form1
 
     Private Sub AcceptCash()
         Dim status, cmd_len As Int32
-        Dim buf(100) As Byte
+        Dim buf(BUF_SIZE) As Byte
         Dim recv_len As Int32
 
         TotalDeposit = 0
@@ -511,7 +511,7 @@ Public Class Form1
 
     Private Sub DeacceptCash()
         Dim status, cmd_len As Int32
-        Dim buf(100) As Byte
+        Dim buf(BUF_SIZE) As Byte
         Dim recv_len As Int32
 
         '=============================================================
@@ -605,7 +605,7 @@ Public Class Form1
 
     Public Sub PayChange(chg As Int32)
         Dim status, cmd_len As Int32
-        Dim buf(100) As Byte
+        Dim buf(BUF_SIZE) As Byte
         Dim recv_len As Int32
         Dim cnt As Byte
 
@@ -747,7 +747,7 @@ Public Class Form1
 
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
         Dim status, cmd_len As Int32
-        Dim buf(100) As Byte
+        Dim buf(BUF_SIZE) As Byte
         Dim dblItem1 As Decimal
 
 
