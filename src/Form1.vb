@@ -570,10 +570,8 @@ Public Class Form1
 
     Public Function CalcCoins() As Int32
         Dim i As Int32
-        Dim Mask As UInt16
         Dim Sum As Int32
 
-        Mask = &H1
         Sum = 0
         For i = 0 To 15
             ' Coins routed to a tube and coins routed to the cashbox both add their credit.
@@ -581,17 +579,14 @@ Public Class Form1
                 ' For example, 3 coins with credit 5 and scaling factor 5 add 75.
                 Sum = Sum + CoinsDeposited(i) * CoinTypeCredit(i) * CoinScalingFactor
             End If
-            Mask <<= 1
         Next
         Return (Sum)
     End Function
 
     Public Function CalcBills() As Int32
         Dim i As Int32
-        Dim Mask As UInt16
         Dim Sum As Int32
 
-        Mask = &H1
         Sum = 0
 
         For i = 0 To 15
