@@ -602,7 +602,7 @@ Public Class Form1
         Dim status, cmd_len As Int32
         Dim buf(BUF_SIZE) As Byte
         Dim recv_len As Int32
-        Dim cnt As Byte
+        Dim coinType As Byte
 
         PayingFlag = False
         ' Splits the change greedily into 100, 25, 10 and 5 units. For example, 185 gives 1, 3, 1
@@ -619,17 +619,17 @@ Public Class Form1
         If (existsCM = True) Then
 
             If (Coin100 > 0) Then
-                cnt = 15
+                coinType = 15
                 For i As Int32 = 0 To 15
                     ' Coin types are chosen by their raw credit byte, not the scaled value. The
                     ' last matching type wins.
                     If CoinTypeCredit(i) = 20 Then
-                        cnt = i
+                        coinType = i
                     End If
                 Next
-                ' cnt stays 15 when no coin type has the wanted credit. So type 15 is never
+                ' coinType stays 15 when no coin type has the wanted credit. So type 15 is never
                 ' dispensed, and without a match nothing is sent for that value.
-                If (cnt <> 15) Then
+                If (coinType <> 15) Then
                     ' PayingFlag is set only when a dispense command is actually sent.
                     PayingFlag = True
                     ' The count goes in the high nibble and the coin type in the low nibble. For
@@ -637,7 +637,7 @@ Public Class Form1
                     ' more are sent in several commands.
                     Do While (Coin100 > 0)
                         buf(0) = &HD
-                        buf(1) = (Math.Min(Coin100, 15) << 4) Or cnt
+                        buf(1) = (Math.Min(Coin100, 15) << 4) Or coinType
                         cmd_len = 2
                         recv_len = BUF_SIZE
                         status = ExecCommand(ifHndl, buf, cmd_len, buf, recv_len)
@@ -646,48 +646,48 @@ Public Class Form1
                 End If
             End If
             If (Coin25 > 0) Then
-                cnt = 15
+                coinType = 15
                 For i As Int32 = 0 To 15
                     If CoinTypeCredit(i) = 5 Then
-                        cnt = i
+                        coinType = i
                     End If
                 Next
-                If (cnt <> 15) Then
+                If (coinType <> 15) Then
                     PayingFlag = True
                     buf(0) = &HD
-                    buf(1) = (Coin25 << 4) Or cnt
+                    buf(1) = (Coin25 << 4) Or coinType
                     cmd_len = 2
                     recv_len = BUF_SIZE
                     status = ExecCommand(ifHndl, buf, cmd_len, buf, recv_len)
                 End If
             End If
             If (Coin10 > 0) Then
-                cnt = 15
+                coinType = 15
                 For i As Int32 = 0 To 15
                     If CoinTypeCredit(i) = 2 Then
-                        cnt = i
+                        coinType = i
                     End If
                 Next
-                If (cnt <> 15) Then
+                If (coinType <> 15) Then
                     PayingFlag = True
                     buf(0) = &HD
-                    buf(1) = (Coin10 << 4) Or cnt
+                    buf(1) = (Coin10 << 4) Or coinType
                     cmd_len = 2
                     recv_len = BUF_SIZE
                     status = ExecCommand(ifHndl, buf, cmd_len, buf, recv_len)
                 End If
             End If
             If (Coin5 > 0) Then
-                cnt = 15
+                coinType = 15
                 For i As Int32 = 0 To 15
                     If CoinTypeCredit(i) = 1 Then
-                        cnt = i
+                        coinType = i
                     End If
                 Next
-                If (cnt <> 15) Then
+                If (coinType <> 15) Then
                     PayingFlag = True
                     buf(0) = &HD
-                    buf(1) = (Coin5 << 4) Or cnt
+                    buf(1) = (Coin5 << 4) Or coinType
                     cmd_len = 2
                     recv_len = BUF_SIZE
                     status = ExecCommand(ifHndl, buf, cmd_len, buf, recv_len)
