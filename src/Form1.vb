@@ -305,41 +305,41 @@ Public Class Form1
     End Sub
 
     Private Sub ParseDataCoinPoll(buf As Byte(), bytes As Int32)
-        Dim sts As Int32 = 0
+        Dim pos As Int32 = 0
         Dim PaidError As Boolean = False
 
         ' The last received byte is never parsed as an event. A reply of 0 or 1 bytes skips the
         ' loop, but the PayingFlag check below still runs.
         bytes = bytes - 1
         While bytes > 0
-            If (buf(sts) And &H80) = &H80 Then
+            If (buf(pos) And &H80) = &H80 Then
                 ' Manual Dispense Report
-                CoinsDispensedManually(buf(sts) And &HF) = (buf(sts) And &H70) \ &H10
-                CoinsInTube(buf(sts) And &HF) = buf(sts + 1)
-                sts = sts + 2
+                CoinsDispensedManually(buf(pos) And &HF) = (buf(pos) And &H70) \ &H10
+                CoinsInTube(buf(pos) And &HF) = buf(pos + 1)
+                pos = pos + 2
                 bytes = bytes - 2
-            ElseIf (buf(sts) And &H40) = &H40 Then
+            ElseIf (buf(pos) And &H40) = &H40 Then
                 ' Coin Deposit Report
-                Select Case (buf(sts) And &H30)
+                Select Case (buf(pos) And &H30)
                     Case &H0 ' Coin Routed To Tube
-                        CoinsDeposited(buf(sts) And &HF) += 1
+                        CoinsDeposited(buf(pos) And &HF) += 1
                         ' The total is recomputed from every per-type count rather than adding one
                         ' coin, so clearing CoinsDeposited alone does not reset it.
                         TotalCoinAccepted = CalcCoins()
                     Case &H10 ' Coin Routed To Cashbox            
-                        CoinsDeposited(buf(sts) And &HF) += 1
+                        CoinsDeposited(buf(pos) And &HF) += 1
                         TotalCoinAccepted = CalcCoins()
                 End Select
-                sts = sts + 2
+                pos = pos + 2
                 bytes = bytes - 2
-            ElseIf (buf(sts) And &H20) = &H20 Then
+            ElseIf (buf(pos) And &H20) = &H20 Then
                 ' Number of Slug Deposited
-                ChangerSlug = buf(sts) And &H1F
-                sts = sts + 1
+                ChangerSlug = buf(pos) And &H1F
+                pos = pos + 1
                 bytes = bytes - 1
             Else
                 ' Changer Status
-                ChangerStatus = buf(sts)
+                ChangerStatus = buf(pos)
                 ' Status 1 triggers CancelVend, which does nothing while the shown deposit is 0.
                 ' Status 2 keeps PayingFlag set past this poll.
                 If (ChangerStatus = 1) Then
@@ -347,7 +347,7 @@ Public Class Form1
                 ElseIf (ChangerStatus = 2) Then
                     PaidError = True
                 End If
-                sts = sts + 1
+                pos = pos + 1
                 bytes = bytes - 1
             End If
         End While
@@ -394,18 +394,18 @@ Public Class Form1
         Dim buf2(BUF_SIZE) As Byte
         Dim recv_len As Int32
 
-        Dim sts As Int32 = 0
+        Dim pos As Int32 = 0
         bytes = bytes - 1
         While bytes > 0
             ' One byte per event. Bits 4 to 6 give the routing and the low nibble gives the bill
             ' type.
-            If (buf(sts) And &H80) = &H80 Then
-                Select Case (buf(sts) And &H70)
+            If (buf(pos) And &H80) = &H80 Then
+                Select Case (buf(pos) And &H70)
                     Case &H0 ' Bill Stacker
-                        BillsStacked(buf(sts) And &HF) = BillsStacked(buf(sts) And &HF) + 1
-                        BillsAccepted(buf(sts) And &HF) = BillsAccepted(buf(sts) And &HF) - 1
+                        BillsStacked(buf(pos) And &HF) = BillsStacked(buf(pos) And &HF) + 1
+                        BillsAccepted(buf(pos) And &HF) = BillsAccepted(buf(pos) And &HF) - 1
                     Case &H10 ' Escrow
-                        BillsAccepted(buf(sts) And &HF) = BillsAccepted(buf(sts) And &HF) + 1
+                        BillsAccepted(buf(pos) And &HF) = BillsAccepted(buf(pos) And &HF) + 1
                         ' Credit is counted when the bill reaches escrow, not when it is stacked.
                         ' The 0x35 0x01 command goes through buf2, so the poll reply in buf that
                         ' is still being walked is not overwritten.
@@ -414,18 +414,18 @@ Public Class Form1
                         cmd_len = 2
                         recv_len = BUF_SIZE
                         status = ExecCommand(ifHndl, buf2, cmd_len, buf2, recv_len)
-                        BillsDeposited(buf(sts) And &HF) = BillsDeposited(buf(sts) And &HF) + 1
+                        BillsDeposited(buf(pos) And &HF) = BillsDeposited(buf(pos) And &HF) + 1
                         TotalBillAccepted = CalcBills()
                     Case &H20 ' Bill Returned to Customer
-                        BillsReturned(buf(sts) And &HF) = BillsReturned(buf(sts) And &HF) + 1
-                        BillsAccepted(buf(sts) And &HF) = BillsAccepted(buf(sts) And &HF) - 1
+                        BillsReturned(buf(pos) And &HF) = BillsReturned(buf(pos) And &HF) + 1
+                        BillsAccepted(buf(pos) And &HF) = BillsAccepted(buf(pos) And &HF) - 1
                 End Select
-                sts = sts + 1
+                pos = pos + 1
                 bytes = bytes - 1
             Else
                 ' Bill Validator Status
-                BillValiStatus = buf(sts)
-                sts = sts + 1
+                BillValiStatus = buf(pos)
+                pos = pos + 1
                 bytes = bytes - 1
             End If
         End While
