@@ -306,7 +306,7 @@ Public Class Form1
 
     Private Sub ParseDataCoinPoll(buf As Byte(), bytes As Int32)
         Dim pos As Int32 = 0
-        Dim PaidError As Boolean = False
+        Dim PayoutBusy As Boolean = False
 
         ' The last received byte is never parsed as an event. A reply of 0 or 1 bytes skips the
         ' loop, but the PayingFlag check below still runs.
@@ -345,7 +345,7 @@ Public Class Form1
                 If (ChangerStatus = 1) Then
                     CancelVend()
                 ElseIf (ChangerStatus = 2) Then
-                    PaidError = True
+                    PayoutBusy = True
                 End If
                 pos = pos + 1
                 bytes = bytes - 1
@@ -355,7 +355,7 @@ Public Class Form1
         ' Once a payout is under way, the first coin poll without changer status 2 clears
         ' PayingFlag and starts the blank timer that re-enables acceptance. A poll with no events
         ' also counts.
-        If (PayingFlag = True) And (PaidError = False) Then
+        If (PayingFlag = True) And (PayoutBusy = False) Then
             PayingFlag = False
             BlankTimer = 0
             BlankTimerEnable = True
