@@ -704,7 +704,7 @@ Public Class Form1
     End Sub
 
     Private Sub CancelVend()
-        Dim dblItem1 As Decimal
+        Dim amount As Decimal
 
         ' PTotalDeposit is the total last shown. A cancel request while it is 0 is ignored.
         If (PTotalDeposit = 0) Then
@@ -723,8 +723,8 @@ Public Class Form1
         Label9.Text = "Canceling ..."
         Change = TotalDeposit
 
-        dblItem1 = Change / BillScalingFactor
-        TextBox2.Text = dblItem1.ToString("F2")
+        amount = Change / BillScalingFactor
+        TextBox2.Text = amount.ToString("F2")
         PayChange(Change)
 
         TotalDeposit = 0
@@ -733,8 +733,8 @@ Public Class Form1
         Array.Clear(CoinsDeposited, 0, 16)
         Array.Clear(BillsDeposited, 0, 16)
 
-        dblItem1 = TotalDeposit / BillScalingFactor
-        TextBox1.Text = dblItem1.ToString("F2")
+        amount = TotalDeposit / BillScalingFactor
+        TextBox1.Text = amount.ToString("F2")
         ' Setting this to 0 matches the zeroed total, so the next tick sees no change and leaves
         ' the buttons disabled.
         PTotalDeposit = TotalDeposit
@@ -743,7 +743,7 @@ Public Class Form1
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
         Dim status, cmd_len As Int32
         Dim buf(BUF_SIZE) As Byte
-        Dim dblItem1 As Decimal
+        Dim amount As Decimal
 
 
         ' At the 500 ms tick, BlankTimer reaches 10 after 10 ticks and AcceptCash runs on the
@@ -790,8 +790,8 @@ Public Class Form1
         ' The display and buttons change only when the total moves. Buttons are only enabled here,
         ' never disabled.
         If (PTotalDeposit <> TotalDeposit) Then
-            dblItem1 = TotalDeposit / BillScalingFactor
-            TextBox1.Text = dblItem1.ToString("F2")
+            amount = TotalDeposit / BillScalingFactor
+            TextBox1.Text = amount.ToString("F2")
             PTotalDeposit = TotalDeposit
             If (TotalDeposit >= Item1_Amount) Then
                 Button1.Enabled = True
@@ -815,7 +815,7 @@ Public Class Form1
     End Sub
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
-        Dim dblItem1 As Decimal
+        Dim amount As Decimal
 
         ' Acceptance is disabled before the change is computed, so no cash arrives mid-sale.
         DeacceptCash()
@@ -831,8 +831,8 @@ Public Class Form1
         ' Button1 is enabled only when TotalDeposit is at least Item1_Amount, so this is never
         ' negative.
         Change = TotalDeposit - Item1_Amount
-        dblItem1 = Change / BillScalingFactor
-        TextBox2.Text = dblItem1.ToString("F2")
+        amount = Change / BillScalingFactor
+        TextBox2.Text = amount.ToString("F2")
         PayChange(Change)
 
         TotalDeposit = 0
@@ -841,14 +841,14 @@ Public Class Form1
         Array.Clear(CoinsDeposited, 0, 16)
         Array.Clear(BillsDeposited, 0, 16)
 
-        dblItem1 = TotalDeposit / BillScalingFactor
-        TextBox1.Text = dblItem1.ToString("F2")
+        amount = TotalDeposit / BillScalingFactor
+        TextBox1.Text = amount.ToString("F2")
         ' Matches the zeroed total so the next tick does not re-enable the buttons.
         PTotalDeposit = TotalDeposit
     End Sub
 
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
-        Dim dblItem1 As Decimal
+        Dim amount As Decimal
 
         DeacceptCash()
 
@@ -862,8 +862,8 @@ Public Class Form1
         Label9.Text = "Thank you for buying ..."
         ' For example, a deposit of 200 gives 65, paid as two 25s, one 10 and one 5.
         Change = TotalDeposit - Item2_Amount
-        dblItem1 = Change / BillScalingFactor
-        TextBox2.Text = dblItem1.ToString("F2")
+        amount = Change / BillScalingFactor
+        TextBox2.Text = amount.ToString("F2")
         PayChange(Change)
 
         TotalDeposit = 0
@@ -872,13 +872,13 @@ Public Class Form1
         Array.Clear(CoinsDeposited, 0, 16)
         Array.Clear(BillsDeposited, 0, 16)
 
-        dblItem1 = TotalDeposit / BillScalingFactor
-        TextBox1.Text = dblItem1.ToString("F2")
+        amount = TotalDeposit / BillScalingFactor
+        TextBox1.Text = amount.ToString("F2")
         PTotalDeposit = TotalDeposit
     End Sub
 
     Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
-        Dim dblItem1 As Decimal
+        Dim amount As Decimal
 
         DeacceptCash()
 
@@ -891,8 +891,8 @@ Public Class Form1
 
         Label9.Text = "Thank you for buying ..."
         Change = TotalDeposit - Item3_Amount
-        dblItem1 = Change / BillScalingFactor
-        TextBox2.Text = dblItem1.ToString("F2")
+        amount = Change / BillScalingFactor
+        TextBox2.Text = amount.ToString("F2")
         PayChange(Change)
 
         TotalDeposit = 0
@@ -901,8 +901,8 @@ Public Class Form1
         Array.Clear(CoinsDeposited, 0, 16)
         Array.Clear(BillsDeposited, 0, 16)
 
-        dblItem1 = TotalDeposit / BillScalingFactor
-        TextBox1.Text = dblItem1.ToString("F2")
+        amount = TotalDeposit / BillScalingFactor
+        TextBox1.Text = amount.ToString("F2")
         PTotalDeposit = TotalDeposit
     End Sub
 
